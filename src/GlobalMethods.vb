@@ -25,6 +25,13 @@ Friend Module GlobalMethods
     ''' </summary>
     Public Const GW_HWNDNEXT As Integer = 2
     Public Const GW_CHILD As Integer = 5
+    ''' <summary>
+    ''' Show commands of user32 ShowWindow, which sysRunExe maps to a ProcessWindowStyle.
+    ''' </summary>
+    Public Const SW_HIDE As Integer = 0
+    Public Const SW_SHOWMINIMIZED As Integer = 2
+    Public Const SW_SHOWMAXIMIZED As Integer = 3
+    Public Const SW_MINIMIZE As Integer = 6
 
     ''' <summary>
     ''' 0 means unset. Each DDE sender replaces it with 5000 milliseconds on first use, and

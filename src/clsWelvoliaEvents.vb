@@ -113,7 +113,7 @@ PROC_ERR:
 	End Sub
 	
 	
-	Private Sub tmrIsAlive_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+	Private Sub tmrIsAlive_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tmrIsAlive.Tick
 		' Static flag so a tick that fires while the previous check is still running returns at
 		' once and checks never overlap. An exit that leaves it True makes every later tick return
 		' immediately.
