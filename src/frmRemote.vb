@@ -101,8 +101,19 @@ Friend Class frmRemote
 	End Sub
 	
 	Private Function Execute(ByVal sName As String, ByVal requestId As Integer, ByVal info As String) As String
+		Execute = WithClient(sName, Function(client) client.Execute(requestId, info))
+	End Function
+	
+	' A client that fails is dropped and attached again once, so one that went away and came back
+	' is reached at once.
+	Private Function WithClient(ByVal sName As String, ByVal action As Func(Of ClientAttach, String)) As String
 		Try
-			Execute = Attached(sName).Execute(requestId, info)
+			Return action(Attached(sName))
+		Catch
+			Drop(sName)
+		End Try
+		Try
+			Return action(Attached(sName))
 		Catch
 			Drop(sName)
 			Throw
@@ -118,16 +129,14 @@ Friend Class frmRemote
 		End Try
 	End Function
 	
-	' A client that went away and came back is attached again at once.
 	Private Sub SetMask(ByVal sName As String, ByVal lMask As Integer)
-		For iTry As Integer = 1 To 2
-			Try
-				Attached(sName).OverrideEvents(lMask)
-				Exit Sub
-			Catch
-				Drop(sName)
-			End Try
-		Next
+		Try
+			WithClient(sName, Function(client)
+				client.OverrideEvents(lMask)
+				Return ""
+			End Function)
+		Catch
+		End Try
 	End Sub
 	
 	' Raised on the client's reader thread; the events object hears it on this form's thread.
