@@ -669,6 +669,7 @@ eIsLogonAttemptSuccessful:
 					SendCommand2("Client", 38, "")
 					SendCommand2("Client", 37, "")
 				Else
+					GetOrSetData(38, "")
 					GetOrSetData(37, "")
 				End If
 			' For any other index nothing is sent. A waiting call then ends only by timeout (error
