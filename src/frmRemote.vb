@@ -124,7 +124,6 @@ Friend Class frmRemote
 		Try
 			Caption = Attached(sName).MainWindowCaption
 		Catch
-			Drop(sName)
 			Caption = ""
 		End Try
 	End Function

@@ -42,6 +42,20 @@ Public Class AuthorTests
     End Sub
 
     <Fact>
+    Public Sub SettersSendTheirValuesInTheAuthorsForm()
+        Using author As StandIn = StandIn.Client("welvoliaAuthor")
+            Dim job As New clsWelvoliaAuthorJob()
+            job.LockTextField("NOTES") = "yes"
+            job.LockTextField("REMARKS") = "yes"
+            job.JobUserField(5) = "out of range"
+            job.BannerText("1") = "Urgent"
+            job.BannerBorder = "no"
+            author.WaitFor("poke 315 ")
+            Assert.Equal({"poke 312 NOT1", "poke 314 1,Urgent", "poke 315 False"}, author.Lines.FindAll(Function(l) l.StartsWith("poke")))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AudioPositionIsWhatTheAuthorComputed()
         Using author As StandIn = StandIn.Client("welvoliaAuthor")
             Dim authorDo As New clsWelvoliaAuthorDo()

@@ -62,9 +62,10 @@ Public NotInheritable Class StandIn
     End Function
 
     ''' <summary>
-    ''' Waits until the program has ended by itself and returns what it printed.
+    ''' Waits (up to thirty seconds) until the program has ended by itself and returns what it printed.
     ''' </summary>
     Public Function Output() As List(Of String)
+        If Not m_Process.WaitForExit(30000) Then Throw New TimeoutException("Still running: " & String.Join(" | ", Lines))
         m_Process.WaitForExit()
         Return Lines
     End Function

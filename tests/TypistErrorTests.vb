@@ -16,4 +16,17 @@ Public Class TypistErrorTests
         Assert.Equal("JobNumber must be greater than 0", typist.GetErrorDesc())
     End Sub
 
+    <Fact>
+    Public Sub WithoutAClientReadsGiveTheirDefaults()
+        Assert.Equal("0", New clsWelvoliaAuthorDo().Position)
+        Assert.Equal("CLOSED", New clsWelvoliaAuthorJob().JobState)
+
+        Dim typist As New clsWelvoliaTypistDo()
+        Dim job As New clsWelvoliaTypistJob()
+        Assert.Equal("0", typist.Length)
+        Assert.False(typist.HasJobStarted)
+        Assert.Equal("CLOSED", job.JobState)
+        Assert.Equal(-1, job.PlaybackSliderPosition)
+    End Sub
+
 End Class

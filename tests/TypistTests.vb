@@ -34,6 +34,10 @@ Public Class TypistTests
             job.JobStatus = "5"
             job.JobStatus = "12"
             Assert.Equal("5", job.JobStatus)
+            job.PlaybuttonImage = -3
+            Assert.Equal(3, job.PlaybuttonImage)
+            Assert.Equal(-1, job.PlaybackSliderPosition)
+            Assert.Equal(2006, job.GetError())
             Assert.DoesNotContain(typist.Lines, Function(l) l.StartsWith("execute 312 12"))
         End Using
     End Sub

@@ -1,7 +1,6 @@
 ' Stand-in for the vendor's attach library: attaches to a running stand-in client (stubs/client)
 ' registered under a name ("Author" or "Typist") over the loopback protocol in Wire.vb.
 Imports System.Net.Sockets
-Imports System.Threading
 
 Namespace Drabetia.Dictation.Client.Attach
 
@@ -12,7 +11,7 @@ Namespace Drabetia.Dictation.Client.Attach
         Private ReadOnly m_Writer As StreamWriter
 
         ''' <summary>
-        ''' Raised from this object's own reader thread for each event the client pushes.
+        ''' Raised off the caller's thread, by this object's reader, for each event the client pushes.
         ''' </summary>
         Public Event ClientEvent(ByVal evId As Integer, ByVal arg As String)
 
@@ -28,8 +27,7 @@ Namespace Drabetia.Dictation.Client.Attach
             Dim events As NetworkStream = Connect(clientName).GetStream()
             Dim eventWriter As New StreamWriter(events) With {.AutoFlush = True, .NewLine = vbLf}
             eventWriter.WriteLine("LISTEN")
-            Dim listener As New Thread(AddressOf ReadEvents) With {.IsBackground = True}
-            listener.Start(New StreamReader(events))
+            ReadEvents(New StreamReader(events))
         End Sub
 
         Public ReadOnly Property MainWindowCaption() As String
@@ -57,13 +55,14 @@ Namespace Drabetia.Dictation.Client.Attach
             End SyncLock
         End Function
 
-        Private Sub ReadEvents(ByVal reader As Object)
+        ' Reads the events as they come, off the caller's thread, holding no thread while it waits.
+        Private Async Sub ReadEvents(ByVal reader As StreamReader)
             Try
-                Dim sLine As String = reader.ReadLine()
+                Dim sLine As String = Await reader.ReadLineAsync().ConfigureAwait(False)
                 Do While sLine IsNot Nothing
                     Dim fields As List(Of String) = SplitFields(sLine)
                     If fields(0) = "EVENT" Then RaiseEvent ClientEvent(CInt(fields(1)), fields(2))
-                    sLine = reader.ReadLine()
+                    sLine = Await reader.ReadLineAsync().ConfigureAwait(False)
                 Loop
             Catch ex As IOException
                 ' The client has gone; no more events come.

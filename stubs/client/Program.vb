@@ -115,6 +115,9 @@ Module Program
             Loop
         Catch ex As IOException
         End Try
+        SyncLock m_Listeners
+            m_Listeners.Remove(writer)
+        End SyncLock
         connection.Close()
     End Sub
 

@@ -185,7 +185,7 @@ int DdeGetData(int hData, char *pDst, int cbMax, int cbOff) {
 }
 
 int DdeFreeDataHandle(int hData) {
-    if (hData <= 0 || hData >= MAX_HANDLES || !data_bytes[hData]) return hData == 1;
+    if (hData <= 0 || hData >= MAX_HANDLES || !data_bytes[hData]) return 0;
     free(data_bytes[hData]);
     data_bytes[hData] = NULL;
     return 1;
