@@ -5,7 +5,7 @@ Namespace UnsafeNative
     ''' <summary>
     ''' The DDEML callback that DdeInitialize takes.
     ''' </summary>
-    Public Delegate Function PFNCALLBACK(ByVal uType As Integer, ByVal uFmt As Integer, ByVal hConv As Integer, ByVal hsz1 As Integer, ByVal hsz2 As Integer, ByVal hData As Integer, ByVal dwData1 As Integer, ByVal dwData2 As Integer) As Integer
+    Friend Delegate Function PFNCALLBACK(ByVal uType As Integer, ByVal uFmt As Integer, ByVal hConv As Integer, ByVal hsz1 As Integer, ByVal hsz2 As Integer, ByVal hData As Integer, ByVal dwData1 As Integer, ByVal dwData2 As Integer) As Integer
 
     ''' <summary>
     ''' The user32 calls the library makes. A ByVal String comes back filled, as in Visual Basic 6;
