@@ -94,12 +94,12 @@ Module Program
                     Case "CONNECT"
                         sAnswer = If(m_Topics.Contains(fields(1)), "OK", "NO")
                     Case "POKE"
-                        Call Handle("poke", fields(2))
+                        Call Handle("poke", Left(fields(2), 3), Mid(fields(2), 4))
                         sAnswer = "OK"
                     Case "REQUEST"
-                        sAnswer = JoinFields("OK", Handle("request", fields(1)))
+                        sAnswer = JoinFields("OK", Handle("request", Left(fields(1), 3), Mid(fields(1), 4)))
                     Case "EXECUTE"
-                        sAnswer = JoinFields("OK", Handle("execute", Left(fields(1) & "   ", 3) & fields(2)))
+                        sAnswer = JoinFields("OK", Handle("execute", fields(1), fields(2)))
                     Case "OVERRIDE"
                         Print("override " & fields(1))
                         sAnswer = "OK"
@@ -121,10 +121,10 @@ Module Program
         connection.Close()
     End Sub
 
-    ' Request number = the first three characters, trimmed; info = the rest.
-    Private Function Handle(ByVal sRoute As String, ByVal sRequest As String) As String
-        Dim lId As Integer = CInt(Val(Left(sRequest, 3).Trim()))
-        Dim sInfo As String = Mid(sRequest, 4)
+    ' Over DDE the request number is the first three characters of the text, trimmed, and the info
+    ' the rest; attached, they come as two fields.
+    Private Function Handle(ByVal sRoute As String, ByVal sId As String, ByVal sInfo As String) As String
+        Dim lId As Integer = CInt(Val(sId.Trim()))
         Print(sRoute & " " & lId & " " & sInfo)
         SyncLock m_Dispatcher
             Return m_Dispatcher.Dispatch(lId, sInfo)
