@@ -50,6 +50,9 @@ Public Class TypistTests
             Assert.True(typistDo.JobEndAsync(0, True, 5))
             typist.WaitFor("execute 17 COMPLETE")
             Assert.True(typistDo.RefreshQueue(2, False, 5))
+            Assert.True(typistDo.JobStartNextAsync(False, 5))
+            Assert.True(typistDo.JobEndAsync(1, True, 5))
+            Assert.True(typistDo.HasJobStarted)
 
             Assert.False(typistDo.RefreshQueue(3, False, 1))
             Assert.Equal(2004, typistDo.GetError())

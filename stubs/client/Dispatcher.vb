@@ -161,14 +161,14 @@ Public Class Dispatcher
     End Sub
 
     ' LEAVEOPEN puts the job back at the head of the personal queue; COMPLETEANDSTARTNEXT starts
-    ' the next one.
+    ' the next one. The complete-job flag reports the end, also when a next job has started.
     Private Sub EndJob(ByVal sOption As String)
         If m_sCurrentJob = "" Then Exit Sub
         If sOption = "LEAVEOPEN" Then m_Personal.Insert(0, m_sCurrentJob)
         m_sCurrentJob = ""
-        m_Flags(141) = True
         m_Flags(142) = False
         If sOption = "COMPLETEANDSTARTNEXT" Then StartNext()
+        m_Flags(141) = True
     End Sub
 
 End Class
