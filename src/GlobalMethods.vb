@@ -182,6 +182,7 @@ wsError:
     Public Function SendCommand(ByRef strExeName As String, ByRef lngCommandNo As Integer, Optional ByRef strData As String = "") As String
         Dim strRvalue As String = String.Empty
         Dim lRet As Integer
+        Dim lErr As Integer
         Dim strTransData As String = ""
 
         RemoteLog("SendCommand strExeName=" & strExeName & " lngCommand=" & GetMessageName(lngCommandNo) & " strData=" & strData)
@@ -245,8 +246,9 @@ wsError:
                 ' DdeInitialize and DdeConnect instead of reusing handles to a server that may be
                 ' gone.
                 If lRet = 0 Or lngCommandNo = 1 Then
-                    If user32.DdeGetLastError(lRet) <> 16390 Then ' Win16-compatibility DDE not supported, thats the error we get when author closes
-                        RemoteLog("SendCommand DDE ERROR=" & user32.DdeGetLastError(lRet))
+                    lErr = user32.DdeGetLastError(DDEClient.g_lInstID)
+                    If lRet = 0 And lErr <> 16390 Then ' DMLERR_INVALIDPARAMETER
+                        RemoteLog("SendCommand DDE ERROR=" & lErr)
                     Else
                         RemoteLog("SendCommand Author closing so call DDE_UnInitialize")
                     End If
@@ -267,6 +269,7 @@ wsError:
     Public Function SendRequest(ByRef strExeName As String, ByRef lngCommandNo As Integer, Optional ByRef strData As String = "") As String
         Dim strRvalue As String = String.Empty
         Dim lRet As Integer
+        Dim lErr As Integer
         Dim strReqData As String = ""
         Dim l As Integer
         Dim strData2 As String = ""
@@ -316,8 +319,10 @@ wsError:
                         ' The handle is freed only after the data has been copied out.
                         Call user32.DdeFreeDataHandle(lRet)
                     Else
-                        Call Log("DDE_ERROR:" & user32.DdeGetLastError(DDEClient.g_lInstID), cls, "SendRequest", 0, 3)
-                        RemoteLog("SendRequest DdeGetLastError=" & user32.DdeGetLastError(lRet))
+                        ' Reading the last error clears it, so it is read once.
+                        lErr = user32.DdeGetLastError(DDEClient.g_lInstID)
+                        Call Log("DDE_ERROR:" & lErr, cls, "SendRequest", 0, 3)
+                        RemoteLog("SendRequest DdeGetLastError=" & lErr)
                     End If
                 Else
                     RemoteLog("SendRequest ERROR g_hDDEConv=" & DDEClient.g_hDDEConv)
@@ -327,8 +332,8 @@ wsError:
                 ' and tears it down for every other error. A torn-down instance is rebuilt by
                 ' DDE_Initialize on the next call.
                 If lRet = 0 Then
-                    RemoteLog("SendRequest DDE ERROR=" & user32.DdeGetLastError(lRet))
-                    If user32.DdeGetLastError(lRet) <> 16390 Then ' Win16-compatibility DDE not supported, thats the error we get when author closes
+                    RemoteLog("SendRequest DDE ERROR=" & lErr)
+                    If lErr <> 16390 Then ' DMLERR_INVALIDPARAMETER
                         DDE_UnInitialize()
                     End If
                 End If

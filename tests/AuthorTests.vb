@@ -71,7 +71,7 @@ Public Class AuthorTests
     End Sub
 
     <Fact>
-    Public Sub AuthorCloseDropsTheConversation()
+    Public Sub ClosingOrLosingTheAuthorDropsTheConversation()
         Dim authorDo As New clsWelvoliaAuthorDo()
         Using first As StandIn = StandIn.Client("welvoliaAuthor")
             authorDo.AuthorMaximize()
@@ -81,6 +81,12 @@ Public Class AuthorTests
         Using second As StandIn = StandIn.Client("welvoliaAuthor")
             authorDo.AuthorMinimize()
             second.WaitFor("poke 3 ")
+        End Using
+        ' The first request after the Author went away fails and drops the conversation.
+        Using third As StandIn = StandIn.Client("welvoliaAuthor")
+            Assert.Equal("0", authorDo.Position)
+            Assert.Equal("0", authorDo.Position)
+            third.WaitFor("request 26 ")
         End Using
     End Sub
 
