@@ -314,7 +314,8 @@ wsError:
                         l = user32.DdeGetData(lRet, Nothing, 0, 0)
                         strData2 = New String(vbNullChar, l)
                         l = user32.DdeGetData(lRet, strData2, strData2.Length, 0)
-                        strRvalue = strData2
+                        ' The size counts the text's terminating null, which is dropped.
+                        strRvalue = strData2.TrimEnd(vbNullChar)
                         RemoteLog("SendRequest ret=" & strRvalue)
                         ' The handle is freed only after the data has been copied out.
                         Call user32.DdeFreeDataHandle(lRet)
@@ -452,8 +453,8 @@ wsError:
                         l = user32.DdeGetData(lRet, Nothing, 0, 0)
                         strData2 = New String(vbNullChar, l)
                         l = user32.DdeGetData(lRet, strData2, strData2.Length, 0)
-                        ' Trim drops surrounding whitespace only.
-                        strReturnData = strData2.Trim()
+                        ' The terminating null is dropped, then surrounding whitespace.
+                        strReturnData = strData2.TrimEnd(vbNullChar).Trim()
                         Call user32.DdeFreeDataHandle(lRet)
                         Call Log("retval: " & strData2, cls, "SendRequest2", 0, 3)
                     Else

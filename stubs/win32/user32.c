@@ -144,7 +144,8 @@ int DdeConnect(int idInst, int hszService, int hszTopic, void *pCC) {
     return fail(idInst, DMLERR_NO_CONV_ESTABLISHED);
 }
 
-/* XTYP_POKE sends pData as the item's data and returns 1; XTYP_REQUEST returns a data handle. */
+/* XTYP_POKE sends pData as the item's data and returns 1; XTYP_REQUEST returns a data handle whose
+ * CF_TEXT data ends with its terminating null, as a server's text reply does. */
 int DdeClientTransaction(const char *pData, int cbData, int hConv, int hszItem, int wFmt, int wType,
                          int dwTimeout, int *pdwResult) {
     (void)wFmt; (void)pdwResult;
@@ -166,7 +167,8 @@ int DdeClientTransaction(const char *pData, int cbData, int hConv, int hszItem, 
         if (!data_bytes[h]) {
             data_bytes[h] = malloc(len + 1);
             memcpy(data_bytes[h], data, len);
-            data_len[h] = len;
+            data_bytes[h][len] = 0;
+            data_len[h] = len + 1;
             free(answer);
             return h;
         }
