@@ -388,11 +388,10 @@ wsError:
                     Call Log("result:" & lRet, cls, "SendCommand2", 0, 3)
                     If lRet = 0 Then
                         ' Error 0 is replaced by 8002, so the raised number is never zero.
-                        Call user32.DdeGetLastError(lErr)
+                        lErr = user32.DdeGetLastError(DDEClient.g_lInstID)
                         If lErr = 0 Then
                             lErr = 8002
                         End If
-                        Call wsErr.Raise(lErr, "DDE Client Transaction failed", "", "", "", "")
                     Else
                         Call user32.DdeFreeDataHandle(lRet)
                     End If
@@ -401,10 +400,17 @@ wsError:
                     Call DDE_FreeStringHandles2()
                     Call Log("DDE_UnInitialize2()", cls, "SendCommand2", 0, 3)
                     Call DDE_UnInitialize2()
+                    ' A failed transaction raises once the handles and the instance are released.
+                    If lRet = 0 Then
+                        Call wsErr.Raise(lErr, "DDE Client Transaction failed", "", "", "", "")
+                    End If
                 Else
                     ' Reached when no conversation could be opened.
                     Call wsErr.Raise(2003, "Argument strExeName must not be blank", "", "", "", "")
                 End If
+            Else
+                Call DDE_UnInitialize2()
+                Call wsErr.Raise(2003, "Argument strExeName must not be blank", "", "", "", "")
             End If
         End If
         SendCommand2 = ""
@@ -467,6 +473,7 @@ wsError:
 
                 Call DDE_UnInitialize2()
             Else
+                Call DDE_UnInitialize2()
                 Call wsErr.Raise(2003, "Argument strExeName must not be blank", "", "", "", "")
             End If
         End If
@@ -519,7 +526,8 @@ wsError:
     End Function
 
     ''' <summary>
-    ''' DdeUninitialize returns 0 on failure, which raises 8003. Otherwise this returns True.
+    ''' DdeUninitialize returns 0 on failure, which raises 8003. Otherwise this returns True. Either
+    ''' way g_lInstID is left at 0, so DDE_Initialize does not reuse the freed instance.
     ''' </summary>
     Public Function DDE_UnInitialize2() As Boolean
         If DDEClient.g_hDDEConv Then
@@ -532,6 +540,7 @@ wsError:
                     Call .Raise(8003, "DDE Unitialize failed", "", "", "", "")
                 End With
             End If
+            DDEClient.g_lInstID = 0
         End If
         DDE_UnInitialize2 = True
     End Function
