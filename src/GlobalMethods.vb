@@ -147,9 +147,10 @@ wsError:
             Dim path As String = ""
             ' search for all instances of wsAuthor.exe
             For Each theProcess As Process In Process.GetProcessesByName("wsAuthor")
+                path = ""
                 Try
-                    ' Reading another process's modules can throw. The exception is swallowed and
-                    ' path keeps the value from the previous pass.
+                    ' Reading another process's modules can throw. The exception is swallowed,
+                    ' path stays empty and the process counts as one without the DLL.
                     path = theProcess.Modules(0).FileName
                 Catch exception As Exception
                     ' ignore any other exception
@@ -158,7 +159,7 @@ wsError:
                 RemoteLog("UsingNetAuthor path=" & path)
                 ' The attached interface is chosen when this DLL sits in the same folder as the
                 ' running wsAuthor exe.
-                If System.IO.File.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "Drabetia.Dictation.Client.Attach.dll")) Then
+                If path <> "" AndAlso System.IO.File.Exists(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(path), "Drabetia.Dictation.Client.Attach.dll")) Then
                     strNetAuthor = "True"
                     Exit For
                 Else
