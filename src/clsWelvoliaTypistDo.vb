@@ -778,9 +778,9 @@ eRefreshQueue:
 		End If
 
 		JobEndAsync = True
-		' Here the wait runs when ExecuteAsync is True; False returns True right after the request
-		' is sent.
-		If ExecuteAsync = True Then
+		' As in the other async methods, the wait runs when ExecuteAsync is False; True returns True
+		' right after the request is sent.
+		If ExecuteAsync = False Then
 			Log("inside executeAsync", cls, "JobEndAsync", 0, 2)
 			JobEndAsync = False
 			' When waiting, sMaxWaitTime must be above 0 or exactly -1. Other values raise error

@@ -7,7 +7,7 @@ Public Class TypistErrorTests
     Public Sub BadArgumentsFailWithError2003()
         Dim typist As New clsWelvoliaTypistDo()
 
-        Assert.False(typist.JobEndAsync(0, True, 0))
+        Assert.False(typist.JobEndAsync(0, False, 0))
         Assert.Equal(2003, typist.GetError())
         Assert.Equal("Argument sMaxWaitTime must be in greater than 0", typist.GetErrorDesc())
 

@@ -47,11 +47,11 @@ Public Class TypistTests
         Using typist As StandIn = StartTypist()
             Dim typistDo As New clsWelvoliaTypistDo()
             Assert.True(typistDo.TypistJobStartSelectedAsync(101, False, 5))
-            Assert.True(typistDo.JobEndAsync(0, True, 5))
+            Assert.True(typistDo.JobEndAsync(0, False, 5))
             typist.WaitFor("execute 17 COMPLETE")
             Assert.True(typistDo.RefreshQueue(2, False, 5))
             Assert.True(typistDo.JobStartNextAsync(False, 5))
-            Assert.True(typistDo.JobEndAsync(1, True, 5))
+            Assert.True(typistDo.JobEndAsync(1, False, 5))
             Assert.True(typistDo.HasJobStarted)
 
             Assert.False(typistDo.RefreshQueue(3, False, 1))
