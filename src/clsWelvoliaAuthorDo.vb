@@ -60,14 +60,14 @@ Public Class clsWelvoliaAuthorDo
         'set the default window state to normal
         'so it can't be something stupid
         strWindowState = WindowState
-        ' The check compares the string form, so both numeric 3 and "3" keep state 3. Anything
-        ' else becomes 1: Nothing, "", "0", "1", "7" or text. Example: WindowState 9 gives
-        ' "9", which fails every test, so intWindowState is 1.
-        If strWindowState <> "2" And strWindowState <> "3" And strWindowState <> "4" And strWindowState <> "5" And strWindowState <> "6" Then
+        ' The check compares the string form, so both numeric 3 and "3" keep state 3, and 0
+        ' keeps 0. Anything else becomes 1: Nothing, "", "1", "7" or text. Example: WindowState 9
+        ' gives "9", which fails every test, so intWindowState is 1.
+        If strWindowState <> "0" And strWindowState <> "2" And strWindowState <> "3" And strWindowState <> "4" And strWindowState <> "5" And strWindowState <> "6" Then
             intWindowState = 1
         Else
             ' This converts the original argument, not strWindowState. The test above
-            ' guarantees it reads as one of 2 to 6, so the conversion succeeds.
+            ' guarantees it reads as 0 or one of 2 to 6, so the conversion succeeds.
             intWindowState = WindowState
         End If
 

@@ -34,9 +34,9 @@ Public Class clsWelvoliaTypistDo
 
 		Dim strItem As String = CStr(WindowState)
 
-		' This is a string test, so only the exact texts "2" to "6" pass; 0, 1, 7, empty, " 3" or
-		' "3.0" all become 1. CInt on the next branch can only see one of those five strings.
-		If strItem <> "2" And strItem <> "3" And strItem <> "4" And strItem <> "5" And strItem <> "6" Then
+		' This is a string test, so only the exact texts "0" and "2" to "6" pass; 1, 7, empty, " 3"
+		' or "3.0" all become 1. CInt on the next branch can only see one of those six strings.
+		If strItem <> "0" And strItem <> "2" And strItem <> "3" And strItem <> "4" And strItem <> "5" And strItem <> "6" Then
 			lWindowNow = 1 'default to normal
 		Else
 			lWindowNow = CInt(WindowState)

@@ -1,8 +1,22 @@
+Imports System.IO
+
 ''' <summary>
 ''' What runs in a caller's own process: the Author through the attached interface (UsingNetAuthor
-''' keeps its answer for the whole process) and client events, through the example program.
+''' keeps its answer for the whole process), client events and the start methods, through the
+''' example program.
 ''' </summary>
 Public Class ClientTests
+
+    <Fact>
+    Public Sub StartDisplayStartsInTheWindowStateItIsGiven()
+        Dim sWorkDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Directory.CreateDirectory(Path.Combine(sWorkDir, "C:\Temp\Drabetia"))
+        StandIn.Example(sWorkDir, "clsWelvoliaAuthorDo AuthorStartDisplay welvoliaAuthor.exe user secret 0").Output()
+        StandIn.Example(sWorkDir, "clsWelvoliaTypistDo TypistStartDisplay welvoliaTypist.exe user secret 0").Output()
+        Dim sLog As String = File.ReadAllText(Path.Combine(sWorkDir, "C:\Temp\Drabetia", "aldaTix.log"))
+        Assert.Contains("strExeName=welvoliaAuthor.exe strUserId=user lngState=0", sLog)
+        Assert.Contains("strExeName=welvoliaTypist.exe strUserId=user lngState=0", sLog)
+    End Sub
 
     <Fact>
     Public Sub TheAuthorBesideTheAttachLibraryIsDrivenThroughIt()
