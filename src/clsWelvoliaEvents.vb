@@ -115,8 +115,7 @@ PROC_ERR:
 	
 	Private Sub tmrIsAlive_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tmrIsAlive.Tick
 		' Static flag so a tick that fires while the previous check is still running returns at
-		' once and checks never overlap. An exit that leaves it True makes every later tick return
-		' immediately.
+		' once and checks never overlap. Every exit of a check clears it.
 		Static bInProgress As Boolean
 		Dim lProcesses As Process() ' array
 		Dim sMsg As String
@@ -153,6 +152,7 @@ PROC_ERR:
 		' are author clients, 4 and 8 are typist clients.
 		Select Case m_lClientType
 			Case 3
+				bInProgress = False
 				Exit Sub
 			Case 1
 				lProcesses = Process.GetProcessesByName("welvoliaAuthor")
@@ -163,6 +163,7 @@ PROC_ERR:
 			Case 8
 				lProcesses = Process.GetProcessesByName("wsClient")
 			Case Else
+				bInProgress = False
 				Exit Sub
 		End Select
 		
