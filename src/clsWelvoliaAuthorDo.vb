@@ -82,9 +82,9 @@ Public Class clsWelvoliaAuthorDo
 
             AuthorStartDisplay = GlobalMethods.StartApplication(strAppName, strUserId, strUserPswd, intWindowState)
         Else
-            strUserPswd = ReflectionHelper.GetPrimitiveValue(Of String)(UserId)
-            strUserId = ReflectionHelper.GetPrimitiveValue(Of String)(UserPswd)
-            AuthorStartDisplay = GlobalMethods.StartApplication(strAppName, strUserPswd, strUserId, intWindowState)
+            strUserId = ReflectionHelper.GetPrimitiveValue(Of String)(UserId)
+            strUserPswd = ReflectionHelper.GetPrimitiveValue(Of String)(UserPswd)
+            AuthorStartDisplay = GlobalMethods.StartApplication(strAppName, strUserId, strUserPswd, intWindowState)
         End If
 
     End Function

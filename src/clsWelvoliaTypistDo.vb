@@ -32,11 +32,11 @@ Public Class clsWelvoliaTypistDo
 			welvoliaExe = "welvoliaTypist.exe"
 		End If
 
-		Dim strItem As String = CStr(WindowState)
+		Dim strWindowState As String = CStr(WindowState)
 
 		' This is a string test, so only the exact texts "0" and "2" to "6" pass; 1, 7, empty, " 3"
 		' or "3.0" all become 1. CInt on the next branch can only see one of those six strings.
-		If strItem <> "0" And strItem <> "2" And strItem <> "3" And strItem <> "4" And strItem <> "5" And strItem <> "6" Then
+		If strWindowState <> "0" And strWindowState <> "2" And strWindowState <> "3" And strWindowState <> "4" And strWindowState <> "5" And strWindowState <> "6" Then
 			lWindowNow = 1 'default to normal
 		Else
 			lWindowNow = CInt(WindowState)
@@ -47,9 +47,9 @@ Public Class clsWelvoliaTypistDo
 			password = UpgradeHelpers.VB6.Utils.ReflectionHelper.GetPrimitiveValue(Of String)(UserPswd) & ",0"
 			TypistStartDisplay = GlobalMethods.StartApplication(welvoliaExe, username, password, lWindowNow)
 		Else
-			password = UpgradeHelpers.VB6.Utils.ReflectionHelper.GetPrimitiveValue(Of String)(UserId)
-			username = UpgradeHelpers.VB6.Utils.ReflectionHelper.GetPrimitiveValue(Of String)(UserPswd)
-			TypistStartDisplay = GlobalMethods.StartApplication(welvoliaExe, password, username, lWindowNow)
+			username = UpgradeHelpers.VB6.Utils.ReflectionHelper.GetPrimitiveValue(Of String)(UserId)
+			password = UpgradeHelpers.VB6.Utils.ReflectionHelper.GetPrimitiveValue(Of String)(UserPswd)
+			TypistStartDisplay = GlobalMethods.StartApplication(welvoliaExe, username, password, lWindowNow)
 
 		End If
 
