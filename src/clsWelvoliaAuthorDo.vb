@@ -41,8 +41,6 @@ Public Class clsWelvoliaAuthorDo
         ' the assignment of the result is skipped, the function returns 0, the Integer
         ' default.
         On Error Resume Next
-        Dim intCmdShow As Integer
-        Dim strCmdLine As String
         Dim strAppName As String
         Dim intWindowState As Integer
         Dim strWindowState As String
@@ -108,7 +106,6 @@ Public Class clsWelvoliaAuthorDo
 
         Dim lngProcId As Integer
         Dim strAppName As String
-        Dim strCmdLine As String
         Dim strUserId As String
         Dim strUserPswd As String
         Dim intWindowState As Integer

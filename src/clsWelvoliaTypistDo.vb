@@ -820,12 +820,7 @@ eJobEndAsync:
 		GetOrSetData = frmRemote.DefInstance.GetTypistData(requestId, info)
 		Exit Function
 eGetData:
-		Dim strWrite As String = CStr(Err.Number) & ":" & Err.Description
-		Dim strPassed As String = cls
-		Dim strFunction As String = "GetData"
-		Dim iError As Integer = 3
-		Dim iNotify As Integer = 0
-		Log(strWrite, strPassed, strFunction, iError, iNotify)
+		Log(CStr(Err.Number) & ":" & Err.Description, cls, "GetData", 3, 0)
 	End Function
 	''' <summary>
 	''' Text of the last error recorded in wsErr, such as the 2003 and 2004 errors raised above.
