@@ -156,17 +156,17 @@ Imports UpgradeHelpers.VB6.Utils
 				' below skips the command.
 				Case "ALL"
 					'UPGRADE_WARNING: Couldn't resolve default property of object FieldName. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldName))
+					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(FieldName)
 				Case "NOTES"
 					TextField = "NOT"
 				Case "UF"
 					TextField = "UFA"
 				Case "UFA"
 					'UPGRADE_WARNING: Couldn't resolve default property of object FieldName. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldName))
+					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(FieldName)
 				Case "UF1", "UF2", "UF3", "UF4", "UF5"
 					'UPGRADE_WARNING: Couldn't resolve default property of object FieldName. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldName))
+					TextField = ReflectionHelper.GetPrimitiveValue(Of String)(FieldName)
 			End Select
 			
 			' Only "true", "yes" or "1" lock the field, and any other value unlocks it.

@@ -51,7 +51,6 @@ Partial Public Class clsWelvoliaEvents
 		' 500 ms, so the client check runs twice a second.
 		tmrIsAlive.Interval = 500
 		tmrIsAlive.Enabled = True
-		tmrIsAlive.Enabled = True
 		Return 0
 PROC_ERR: 
 		GlobalMethods.Log(CStr(Err.Number) & ":" & Err.Description, cls, "StartListenForEvents", 3, 0)

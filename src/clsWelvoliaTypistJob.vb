@@ -594,9 +594,9 @@ L0:
             ' by JobUserField. Non-numeric FieldNo counts as 0 through Val.
             If Val(ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo)) >= 0 And Val(ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo)) <= 9 Then
                 If g_blnIswsiTypist Then
-                    Return SendRequest("Typist", 233, ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldNo)))
+                    Return SendRequest("Typist", 233, ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo))
                 Else
-                    Return GetOrSetData(233, ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldNo)))
+                    Return GetOrSetData(233, ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo))
                 End If
             End If
             Return String.Empty
@@ -607,9 +607,9 @@ L0:
             ' Same 0 to 9 range and Val rule as JobUserFieldDesc.
             If Val(ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo)) >= 0 And Val(ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo)) <= 9 Then
                 If g_blnIswsiTypist Then
-                    Return SendRequest("Typist", 234, ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldNo)))
+                    Return SendRequest("Typist", 234, ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo))
                 Else
-                    Return GetOrSetData(234, ReflectionHelper.GetPrimitiveValue(Of String)(ReflectionHelper.GetPrimitiveValue(FieldNo)))
+                    Return GetOrSetData(234, ReflectionHelper.GetPrimitiveValue(Of String)(FieldNo))
                 End If
             End If
             Return String.Empty
