@@ -21,7 +21,7 @@ Imports UpgradeHelpers.VB6.Utils
 		End Get
 		Set(ByVal Value As String)
 			' The value is cut to 256 characters, and shorter values pass unchanged.
-			Call GlobalMethods.SendCommand("Author", 301, Left(Value, 256))
+			Call GlobalMethods.SendCommand("Author", 301, Left(Value, GlobalMethods.USERFIELD_LEN))
 		End Set
 	End Property
 	

@@ -276,9 +276,9 @@ Imports UpgradeHelpers.VB6.Utils
                     ' The field number is sent as a prefix of the value. For example, field 3 with
                     ' "abc" is sent as "3abc". The value is capped at 256 characters, and an
                     ' out-of-range field is ignored.
-                    SendCommand("Typist", 314, FieldNo & Left(Value, 256))
+                    SendCommand("Typist", 314, FieldNo & Left(Value, USERFIELD_LEN))
                 Else
-                    GetOrSetData(314, FieldNo & Left(Value, 256))
+                    GetOrSetData(314, FieldNo & Left(Value, USERFIELD_LEN))
                 End If
             End If
         End Set
