@@ -325,7 +325,7 @@ Imports UpgradeHelpers.VB6.Utils
         Get
             ' Playback members address "Client" through SendRequest2 and SendCommand2, not
             ' "Typist".
-            On Error GoTo L0
+            On Error GoTo ePlaybackSliderPosition
             Dim sSlider As String = ""
             If g_blnIswsiTypist Then
                 sSlider = SendRequest2("Client", 239, "")
@@ -338,48 +338,48 @@ Imports UpgradeHelpers.VB6.Utils
             If sSlider.Length = 0 Then wsErr.Raise(2006, "Failed to get the Playback slider position", "", "", "", "")
             Return CInt(sSlider)
 ' Reached only on error. The Return statements above leave before this label.
-L0:
+ePlaybackSliderPosition:
             Log(Err.Number & ":" & Err.Description, cls, "PlaybackSliderPosition", 3, 0)
             Return -1
         End Get
         Set(ByVal Val As Integer)
             ' Errors while setting are discarded, and the caller gets no indication that the write
             ' failed.
-            On Error GoTo L0
+            On Error GoTo ePlaybackSliderPosition
             If g_blnIswsiTypist Then
                 SendCommand2("Client", 318, CStr(Val))
             Else
                 GetOrSetData(318, CStr(Val))
             End If
-L0:
+ePlaybackSliderPosition:
         End Set
     End Property
     Public Property PlaybackTimeCaption() As String
         Get
-            On Error GoTo L0
+            On Error GoTo ePlaybackTimeCaption
             If g_blnIswsiTypist Then
                 Return SendRequest2("Client", 240, "")
             Else
                 Return GetOrSetData(240)
             End If
 ' Failures are returned as the string "-1", not as an empty string.
-L0:
+ePlaybackTimeCaption:
             Log(Err.Number & ":" & Err.Description, cls, "PlaybackTimeCaption", 3, 0)
             Return "-1"
         End Get
         Set(ByVal Val As String)
-            On Error GoTo L0
+            On Error GoTo ePlaybackTimeCaption
             If g_blnIswsiTypist Then
                 SendCommand2("Client", 319, Val)
             Else
                 GetOrSetData(319, Val)
             End If
-L0:
+ePlaybackTimeCaption:
         End Set
     End Property
     Public Property PlaybuttonImage() As Integer
         Get
-            On Error GoTo L0
+            On Error GoTo ePlaybuttonImage
             Dim sImage As String = ""
             If g_blnIswsiTypist Then
                 sImage = SendRequest2("Client", 241, "")
@@ -391,18 +391,18 @@ L0:
             If sImage.Length = 0 Then wsErr.Raise(2006, "Failed to get the playbutton image", "", "", "", "")
             ' Negative replies are returned as positive, so -1 can only mean failure.
             Return System.Math.Abs(CInt(sImage))
-L0:
+ePlaybuttonImage:
             Log(Err.Number & ":" & Err.Description, cls, "PlayButtonImage", 3, 0)
             Return -1
         End Get
         Set(ByVal Val As Integer)
-            On Error GoTo L0
+            On Error GoTo ePlaybuttonImage
             If g_blnIswsiTypist Then
                 SendCommand2("Client", 320, CStr(Val))
             Else
                 GetOrSetData(320, CStr(Val))
             End If
-L0:
+ePlaybuttonImage:
         End Set
     End Property
     Public Property JobHidden() As String
@@ -661,11 +661,11 @@ L0:
     ''' pass the value in info and ignore the result.
     ''' </summary>
     Private Function GetOrSetData(ByVal requestId As Integer, Optional ByVal info As String = "") As String
-        On Error GoTo L0
+        On Error GoTo eGetData
         Return frmRemote.DefInstance.GetTypistData(requestId, info)
 ' After logging, the function falls off the end and returns Nothing. Callers see that as an empty
 ' string when they compare it with "".
-L0:
+eGetData:
         Log(Err.Number & ":" & Err.Description, cls, "GetData", 3, 0)
     End Function
     ''' <summary>
