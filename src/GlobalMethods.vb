@@ -1201,7 +1201,7 @@ wsError:
         Static blnDisable As Boolean = False
         Dim strLogPath As String
         Dim ff As Integer
-        Dim dimfD As System.IO.FileInfo
+        Dim fiLog As System.IO.FileInfo
         ' Long, because FileInfo.Length is 64-bit.
         Dim lngLen As Long
 
@@ -1221,8 +1221,8 @@ wsError:
             Print(ff, wString.sFormat2("[{0}] {1}" & vbCrLf, Format(Now, "M/d/yy h:mm:ss.fff"), msg, "", "", ""))
             Call FileClose(ff)
 
-            dimfD = New System.IO.FileInfo(System.IO.Path.Combine(strLogPath, "aldaTix.log"))
-            lngLen = dimfD.Length
+            fiLog = New System.IO.FileInfo(System.IO.Path.Combine(strLogPath, "aldaTix.log"))
+            lngLen = fiLog.Length
             ' The size is checked after writing, so the file can pass 10,000,000 bytes by one
             ' line. It is then renamed to aldaTix.bak, replacing any older backup, so at most two
             ' files remain.
